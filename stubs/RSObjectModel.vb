@@ -11,8 +11,9 @@ Namespace RSObjectModel
         Public Shared ReadOnly Property CustomTables As New CustomTableList
         Public Shared ReadOnly Property DataService As New DataServices
 
-        Friend Shared ReadOnly Property ConnectionString As String =
-            If(Environment.GetEnvironmentVariable("OFFERS_DB"), "Server=localhost;Database=offers;User ID=offers;Password=offers")
+        ''' <summary>User variables are allowed, so a script such as stubs/sample-data.sql runs through SQLNonQuery.</summary>
+        Friend Shared ReadOnly Property ConnectionString As String = New MySqlConnectionStringBuilder(
+            If(Environment.GetEnvironmentVariable("OFFERS_DB"), "Server=localhost;Database=offers;User ID=offers;Password=offers")) With {.AllowUserVariables = True}.ConnectionString
 
         ''' <summary>Fills a table named tableName from sql, with the server's schema and primary key.</summary>
         Friend Shared Function Query(sql As String, Optional tableName As String = "Table") As DataTable

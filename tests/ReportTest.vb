@@ -19,11 +19,7 @@ Public MustInherit Class ReportTest
     End Sub
 
     Protected Shared Sub Execute(sql As String)
-        Dim settings As New MySqlConnectionStringBuilder(If(Environment.GetEnvironmentVariable("OFFERS_DB"), "Server=localhost;Database=offers;User ID=offers;Password=offers")) With {.AllowUserVariables = True}
-        Using connection As New MySqlConnection(settings.ConnectionString), command As New MySqlCommand(sql, connection)
-            connection.Open()
-            command.ExecuteNonQuery()
-        End Using
+        RSObjectModel.Application.DataService.Datasave.SQLNonQuery(sql)
     End Sub
 
     Protected Shared Function Monday() As Date
