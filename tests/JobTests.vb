@@ -70,13 +70,17 @@ Public Class JobTests
         Dim closer As New Timer With {.Interval = 300}
         AddHandler closer.Tick, Sub()
                                     ticks += 1
-                                    If ticks = 1 Then Application.OpenForms.Cast(Of Form).First.Close()
+                                    If ticks = 1 Then
+                                        Data.Tables("CandidatesList2").Rows.Add("s1", "c1", "Acme", "o1").AcceptChanges()
+                                        Application.OpenForms.Cast(Of Form).First.Close()
+                                    End If
                                     If ticks = 20 Then Application.ExitThread()
                                 End Sub
         closer.Start()
         Example.Program.Main()
         closer.Stop()
         Assert.True(ticks < 20, "the report did not close")
+        Assert.Empty(Data.Tables("CandidatesList2").Rows)
         Assert.Empty(Shown)
     End Sub
 End Class
