@@ -28,11 +28,11 @@ Public Class Form1
         "INNER JOIN Offers ON CandidatesList2.OfferId = Offers.OfferId "
 
     ''' <summary>
-    ''' {0} is the prefix with quotes doubled, {1} and {2} are yyyy-MM-dd dates; the time suffixes
-    ''' make both end days count in full, so a Monday-to-Sunday range runs from Monday 00:00:00 to
-    ''' Sunday 23:59:59.
+    ''' {0} is the prefix with quotes doubled, {1} is the start date and {2} the day after the end
+    ''' date, both yyyy-MM-dd, so both end days count in full: a Monday-to-Sunday range runs from
+    ''' Monday 00:00:00 up to, but not including, the next Monday 00:00:00.
     ''' </summary>
-    Dim whereClause As String = "Where Offers.Username Like '{0}%' AND Offers.DateOffered >= '{1}T00:00:00' AND DateOffered <= '{2}T23:59:59'"
+    Dim whereClause As String = "Where Offers.Username Like '{0}%' AND Offers.DateOffered >= '{1}T00:00:00' AND DateOffered < '{2}T00:00:00'"
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The data object and dsData must exist before any double-click, which merges server rows
         ' into dsData.
@@ -187,7 +187,7 @@ Public Class Form1
             End If
             Cursor.Current = Cursors.WaitCursor
 
-            dtResults = RSObjectModel.Application.DataService.DataServer.SQLQuery(sqlQuery & String.Format(whereClause, Replace(selectedUser, "'", "''"), startDate.ToString("yyyy-MM-dd"), endDate.ToString("yyyy-MM-dd")))
+            dtResults = RSObjectModel.Application.DataService.DataServer.SQLQuery(sqlQuery & String.Format(whereClause, Replace(selectedUser, "'", "''"), startDate.ToString("yyyy-MM-dd"), endDate.AddDays(1).ToString("yyyy-MM-dd")))
 
             BindingSource1.DataSource = dtResults
             DataGridView1.DataSource = BindingSource1
@@ -217,11 +217,14 @@ Public Class Form1
 
     Private Sub BarCheckItem1_CheckedChanged(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
 
-        ' When checked, the prefix and the combo text are emptied; when unchecked, the combo's
+        ' When checked, the prefix and the combo text are emptied, with the combo's handler
+        ' detached so that it does not uncheck the item again; when unchecked, the combo's
         ' current value becomes the prefix again.
         If BarCheckItem1.Checked Then
             selectedUser = ""
+            RemoveHandler Me.BarEditItem1.EditValueChanged, AddressOf OnConsultantSelected
             BarEditItem1.EditValue = String.Empty
+            AddHandler Me.BarEditItem1.EditValueChanged, AddressOf OnConsultantSelected
         Else
             selectedUser = BarEditItem1.EditValue
         End If
@@ -297,8 +300,15 @@ Public Class Form1
         ' CandidatesList2 edits no longer count toward HasChanges below.
         dsData.Tables("CandidatesList2").Clear()
         If dsData.HasChanges() Then
-            ' Returns True on both paths.
-            MessageBox.Show("Do you want to save the changes to the Offers ?", "Save Changes", MessageBoxButtons.YesNo)
+            ' Yes saves the pending changes as a double-click does; returns True on both paths.
+            If MessageBox.Show("Do you want to save the changes to the Offers ?", "Save Changes", MessageBoxButtons.YesNo) = DialogResult.Yes Then
+                Try
+                    RSObjectModel.Application.DataService.Datasave.SaveData(dsData.GetChanges)
+                    dsData.AcceptChanges()
+                Catch ex As Exception
+                    MessageBox.Show("Error saving changes")
+                End Try
+            End If
             Return True
         Else
             Return True

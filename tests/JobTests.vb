@@ -28,6 +28,7 @@ Public Class JobTests
         Find(Of ComboBox).SelectedItem = "bob"
         Assert.Equal({"o3"}, Listed)
         Find(Of CheckBox).Checked = True
+        Assert.True(Find(Of CheckBox).Checked)
         Assert.Equal({"o1", "o2", "o3", "o4"}, Listed)
         Assert.Equal(-1, Find(Of ComboBox).SelectedIndex)
     End Sub
@@ -72,15 +73,19 @@ Public Class JobTests
                                     ticks += 1
                                     If ticks = 1 Then
                                         Data.Tables("CandidatesList2").Rows.Add("s1", "c1", "Acme", "o1").AcceptChanges()
+                                        Data.Merge(RSObjectModel.Application.DataService.DataServer.SelectFromTable("Offers", "OfferId = 'o1'"))
+                                        Data.Tables("Offers").Rows(0)("Position") = "Lead Developer"
                                         Application.OpenForms.Cast(Of Form).First.Close()
                                     End If
                                     If ticks = 20 Then Application.ExitThread()
                                 End Sub
         closer.Start()
+        Answers.Enqueue(Reply(DialogResult.Yes))
         Example.Program.Main()
         closer.Stop()
         Assert.True(ticks < 20, "the report did not close")
         Assert.Empty(Data.Tables("CandidatesList2").Rows)
-        Assert.Empty(Shown)
+        Assert.Equal({"Save Changes|Do you want to save the changes to the Offers ?"}, Shown)
+        Assert.Equal("Lead Developer", Scalar("SELECT Position FROM Offers WHERE OfferId = 'o1'"))
     End Sub
 End Class
