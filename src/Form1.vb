@@ -232,9 +232,8 @@ Public Class Form1
     End Sub
 
     Private Sub DataGridView1_DoubleClick(sender As Object, e As EventArgs) Handles DataGridView1.DoubleClick
-        Dim Form As Object
-        Dim candrow As DataRow
-        Dim retVal As Integer
+        Dim offerForm As Object
+        Dim offerRow As DataRow
         Dim offerId As String
 
         Dim dt As DataTable
@@ -254,21 +253,21 @@ Public Class Form1
             dsData.Merge(dt, True, MissingSchemaAction.Ignore)
 
             ' Rows.Find searches on the Offers table's primary key using the OfferId string.
-            candrow = dsData.Tables("Offers").Rows.Find(offerId)
-            If candrow Is Nothing Then
+            offerRow = dsData.Tables("Offers").Rows.Find(offerId)
+            If offerRow Is Nothing Then
                 MessageBox.Show("Error getting data from server")
                 Exit Sub
             End If
             ' Loads the shortlist rows for the offer's ShortlistId so they are present in dsData
             ' before the offer form is built for that ShortlistId.
-            dt = RSObjectModel.Application.DataService.DataServer.SelectFromTable("CandidatesList2", String.Format("ShortlistId = '{0}'", Replace(candrow("ShortlistId").ToString, "'", "''")))
+            dt = RSObjectModel.Application.DataService.DataServer.SelectFromTable("CandidatesList2", String.Format("ShortlistId = '{0}'", Replace(offerRow("ShortlistId").ToString, "'", "''")))
             dsData.Merge(dt, True, MissingSchemaAction.Ignore)
             dt.Dispose()
 
-            Form = RSObjectModel.Application.Factory.GetOfferForm(candrow("ShortlistId").ToString)
+            offerForm = RSObjectModel.Application.Factory.GetOfferForm(offerRow("ShortlistId").ToString)
 
-            retVal = Form.ShowDialog
-            Form.dispose()
+            offerForm.ShowDialog()
+            offerForm.Dispose()
 
             ' HasChanges covers the whole data set, so any pending edits in other tables are also
             ' sent in this save.
