@@ -299,7 +299,7 @@ Public Class Form1
         ' CandidatesList2 edits no longer count toward HasChanges below.
         dsData.Tables("CandidatesList2").Clear()
         If dsData.HasChanges() Then
-            ' Yes saves the pending changes as a double-click does; returns True on both paths.
+            ' Yes saves the pending changes as a double-click does.
             If MessageBox.Show("Do you want to save the changes to the Offers ?", "Save Changes", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 Try
                     RSObjectModel.Application.DataService.Datasave.SaveData(dsData.GetChanges)
@@ -308,10 +308,8 @@ Public Class Form1
                     MessageBox.Show("Error saving changes")
                 End Try
             End If
-            Return True
-        Else
-            Return True
         End If
+        Return True
     End Function
 
 End Class
